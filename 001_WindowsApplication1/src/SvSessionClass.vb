@@ -83,10 +83,68 @@ Partial Class SvSessionClass
         End Select
     End Sub
 
+    '------------------------------------------------Process_Shutdown-----------------------------------------------
+    Private Sub Process_Shutdown()
+        If clClass <> 0 Then
+            MainForm.Invoke(New sDGVDelegate(AddressOf MainForm.Set_sDGV), clClass-1, clGrpNo-1, 0, "Down")
+            ClSocket.Close()
+            SyncLock SvSessionList.SyncRoot
+                SvSessionList(clClass-1, clGrpNo-1) = Nothing
+            End SyncLock
+        End If
+    End Sub
+
+    '------------------------------------------------Process_Entry-----------------------------------------------
+    Private Sub Process_Entry(ByVal cmd() As String)
+        Dim i, cno, gno As Integer
+        Dim bAll As Boolean
+        If cmd.Length < 3 OrElse Not Integer.TryParse(cmd(1), cno) OrElse String.IsNullOrEmpty(cmd(2)) Then
+            Exit Sub
+        End If
+        gno = Asc(cmd(2)) - Asc("A") + 1
+        SyncLock SvSessionList.SyncRoot
+            If cno < 1 OrElse cno > MaxNoClass OrElse gno < 1 OrElse gno > NoGroup OrElse Not SvSessionList(cno-1, gno-1) Is Nothing Then
+                SvWriteLine("EERR" & Splitter & cmd(1) & Splitter & cmd(2))
+                Exit Sub
+            End If
+            clClass = cno
+            clGroup = cmd(2)
+            clGrpNo = gno
+            SvSessionList(clClass-1, clGrpNo-1) = Me
+            bAll = True
+            For i = 0 To (NoGroup-1)
+                If SvSessionList(clClass-1, i) Is Nothing Then bAll = False
+            Next
+        End SyncLock
+        MainForm.Invoke(New sDGVDelegate(AddressOf MainForm.Set_sDGV), clClass-1, clGrpNo-1, 0, "ENTRY")
+        If bAll Then
+            Inform_Entry(clClass)
+        End If
+    End Sub
+
     Public Sub Inform_Entry(ByVal ClassNo As Integer)
         ClassStatus(ClassNo - 1) = 1
         NoClass += 1
         MainForm.Invoke(New MsgDelegate(AddressOf MessageBox.Show), MainForm, "クラス" + CStr(ClassNo) + "のエントリーが完了しました。実験を開始するには実験開始ボタンをクリックしてください。", "エントリー完了通知", MessageBoxButtons.OK, MessageBoxIcon.Information)
+    End Sub
+
+    '------------------------------------------------Inform_Step-----------------------------------------------
+    Private Sub Inform_Step(ByVal ClassNo As Integer)
+        Dim g, k As Integer
+        Dim t As Integer = TrialCounter(ClassNo-1)
+        For g = 0 To (NoGroup-1)
+            For k = 0 To 2
+                MainForm.Invoke(New iDGVDelegate(AddressOf MainForm.Set_iDGV), ClassNo-1, g, t*3+1+k, StepData(ClassNo-1, g, t, k))
+            Next
+        Next
+        MainForm.Invoke(New MsgDelegate(AddressOf MessageBox.Show), MainForm, "クラス" + CStr(ClassNo) + "のステップデータが揃いました。", "ステップ結果通知", MessageBoxButtons.OK, MessageBoxIcon.Information)
+    End Sub
+
+    '------------------------------------------------Process_MSG-----------------------------------------------
+    Private Sub Process_MSG(ByVal cmd() As String)
+        Send_AllGroups(clClass, "MSG" & Splitter & TrialCounter(clClass-1) & Splitter & clClass & Splitter & clGroup & Splitter & cmd(4))
+        Save_Log(clClass, cmd)
+        MainForm.Invoke(New RTBDelegate(AddressOf MainForm.Set_RTB), clClass, clGroup, cmd(4))
     End Sub
     '------------------------------------------------Process_Step-----------------------------------------------
     Private Sub Process_Step(ByVal cmd() As String)
