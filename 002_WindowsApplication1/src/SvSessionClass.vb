@@ -119,10 +119,10 @@ Class SvSessionClass
             SvWriteLine("EERR:" & cmd(1) & ":" & cmd(2))
             Exit Sub
         End If
-        clClass = cno
-        clGroup = cmd(2)
-        clGrpNo = gno
-        If SvSessionList(clClass - 1, clGrpNo - 1) Is Nothing Then
+        If SvSessionList(cno - 1, gno - 1) Is Nothing Then
+            clClass = cno
+            clGroup = cmd(2)
+            clGrpNo = gno
             RaiseEvent SvChgStatus(clClass, clGrpNo, "ENTRY")
             SyncLock SvSessionList.SyncRoot
                 SvSessionList(clClass - 1, clGrpNo - 1) = Me
