@@ -334,7 +334,7 @@ Public Class Form1
                         End If
                         lstr = lstr & stp(spn)              'ステップ行の項目名を追加
                         For col = 0 To .Columns.Count - 1   'A列から最後の列までの値を順に
-                            If .Rows(row + spn).Cells(col).Value <> "" Then     '空文字でなければ
+                            If CStr(.Rows(row + spn).Cells(col).Value) <> "" Then     '空文字でなければ
                                 lstr = lstr & .Rows(row + spn).Cells(col).Value.ToString    '値を追加
                                 If col < .Columns.Count - 1 Then      'E列以外は
                                     lstr = lstr & ","                       'カンマを追加
