@@ -132,8 +132,7 @@ Public Class Form1
         ' ClassStatus values are 0 ended or not entered, 1 entered, 2 experiment running, 3
         ' chatting. ClassNo is 1-based.
         ClassStatus(ClassNo - 1) = 1                             'ClassStatusの設定
-        ' NoClass goes up once per entry event. Output_Log and Output_Result save classes 1 to
-        ' NoClass.
+        ' NoClass goes up once per entry event.
         NoClass += 1                                        'エントリーしたクラスの数
         MessageBox.Show("クラス" & ClassNo & "のエントリーが完了しました。実験を開始するには実験開始ボタンをクリックしてください。", "エントリー完了通知", MessageBoxButtons.OK, MessageBoxIcon.Information)
     End Sub
@@ -264,7 +263,7 @@ Public Class Form1
         Dim ClNo As Integer
         Dim FName As String
 
-        For ClNo = 0 To NoClass - 1
+        For ClNo = 0 To MaxNoClass - 1
             FName = Gen_FileName("C", ClNo + 1)                 'ファイル名の生成
             ' Classes with no completed trial get no chat log file. ClNo 0-4 selects ChatLog1-5.
             If TrialCounter(ClNo) > 0 Then
@@ -302,7 +301,7 @@ Public Class Form1
     Private Sub Output_Result()             'Resultファイル（DataGridViewをシリアライズしたファイル）を出力するルーチン
         Dim ClNo As Integer
         Dim FName As String
-        For ClNo = 0 To NoClass - 1
+        For ClNo = 0 To MaxNoClass - 1
             If TrialCounter(ClNo) > 0 Then
                 FName = Gen_FileName("S", ClNo + 1)         'ファイル名の生成
                 Save_DataGridView(ClNo + 1, FName)
