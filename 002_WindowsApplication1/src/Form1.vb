@@ -18,8 +18,7 @@ Public Class Form1
         Dim groupno As Integer
         Dim stepno As Integer
 
-        ' The Inform_* handlers write to DGV and RTBX without Invoke. This setting keeps those
-        ' writes from throwing when a handler runs off the UI thread.
+        ' The Inform_* handlers run on the UI thread through Invoke (see SvSessionThread).
         CheckForIllegalCrossThreadCalls = False         'スレッドセーフでない例外禁止の解除
 
         ' TrialCounter, ExEndFlag and ClassStatus are indexed together, so they need at least the
@@ -114,11 +113,11 @@ Public Class Form1
                 Dim SvSs As New SvSessionClass(svsock)              'SvSessionクラスのオブジェクトを生成
                 ' Handlers are bound before SvStartThread so no event from the session is raised
                 ' without a listener.
-                AddHandler SvSs.SvEntry, AddressOf Inform_Entry     'Entryイベントのアドレスハンドラのバインド
-                AddHandler SvSs.SvStep, AddressOf Inform_Step       'Stepイベントのアドレスハンドラのバインド
-                AddHandler SvSs.SvChat, AddressOf Inform_Chat       'Chatイベントのアドレスハンドラのバインド
-                AddHandler SvSs.SvMsg, AddressOf Inform_Msg         'Msgイベントのアドレスハンドラのバインド
-                AddHandler SvSs.SvChgStatus, AddressOf Inform_Status    'ChgStatusイベントのアドレスハンドラのバインド
+                AddHandler SvSs.SvEntry, Sub(c As Integer) Invoke(New MethodInvoker(Sub() Inform_Entry(c)))     'Entryイベントのアドレスハンドラのバインド
+                AddHandler SvSs.SvStep, Sub(c As Integer) Invoke(New MethodInvoker(Sub() Inform_Step(c)))       'Stepイベントのアドレスハンドラのバインド
+                AddHandler SvSs.SvChat, Sub(c As Integer, t As Integer) Invoke(New MethodInvoker(Sub() Inform_Chat(c, t)))       'Chatイベントのアドレスハンドラのバインド
+                AddHandler SvSs.SvMsg, Sub(c As Integer, g As String, t As Integer, m As String) Invoke(New MethodInvoker(Sub() Inform_Msg(c, g, t, m)))         'Msgイベントのアドレスハンドラのバインド
+                AddHandler SvSs.SvChgStatus, Sub(c As Integer, g As Integer, st As String) Invoke(New MethodInvoker(Sub() Inform_Status(c, g, st)))    'ChgStatusイベントのアドレスハンドラのバインド
                 SvSs.SvStartThread()                                'サーバーセッションを開始
             End While
         Catch ex As Exception
