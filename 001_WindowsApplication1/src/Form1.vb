@@ -88,6 +88,7 @@ Public Class Form1
             DGV(i).Enabled = True
             DGV(i).ColumnCount = 5
             DGV(i).RowCount = 1 + 3 * 10
+            DGV(i).AllowUserToAddRows = False
             DGV(i).AutoSize = False
             For j = 65 To 69 'Asc("A")
                 DGV(i).Columns(j - 65).Frozen = False               '与えられたコンポーネントがすべてのフォーカスなしに適合していないスクロールの間に，凍結されていないようにします

@@ -42,7 +42,7 @@ Public Class ServerTests
     End Sub
 
     <Fact>
-    Public Sub StepRoundsSendProgressFillTheGridAndRankAfterTrial3()
+    Public Sub StepRoundsSendProgressFillTheGridAndRankAfterTrials3And6And10()
         Dim cs = Client.EnterAll(3)
         Assert.Equal({"1", "2", "3", "4", "5"}.Select(Function(p) "PRGRSS" & Sep & p), Round(cs, 1, 2, 3, 4, 5))
         For Each row In {1, 2, 3}
@@ -56,6 +56,24 @@ Public Class ServerTests
         Assert.All(cs, Sub(c) Assert.Equal(all, c.NextLine()))
         Notice("チャット開始通知")
         Assert.Equal({3, 3, 5, 8, 11}, Enumerable.Range(0, 5).Select(Function(col) CInt(Cell(3, col, 9))))
+        ' Trials 4 to 10 at steps 1 to 5, ranked again after trials 6 and 10.
+        For t = 4 To 10
+            Round(cs, 1, 2, 3, 4, 5)
+            If t = 6 Then
+                all = String.Join(Sep, "ALLDATA", 5, 6, 4, 9, 3, 14, 2, 20, 1, 26)
+                Assert.All(cs, Sub(c) Assert.Equal(all, c.NextLine()))
+                Notice("チャット開始通知")
+                ' 002 counts trial 6 only once this notice is closed: the next steps wait for it.
+                Thread.Sleep(200)
+            End If
+        Next
+        all = String.Join(Sep, "ALLDATA", 5, 10, 4, 17, 3, 26, 2, 36, 1, 46)
+        Assert.All(cs, Sub(c) Assert.Equal(all, c.NextLine()))
+        ' Trial 10 fills the grid's last three rows, 28 to 30.
+        For Each row In {28, 29}
+            Assert.Equal({1, 2, 3, 4, 5}, Enumerable.Range(0, 5).Select(Function(col) CInt(Cell(3, col, row))))
+        Next
+        Assert.Equal({10, 17, 26, 36, 46}, Enumerable.Range(0, 5).Select(Function(col) CInt(Cell(3, col, 30))))
         For Each c In cs
             c.Dispose()
         Next

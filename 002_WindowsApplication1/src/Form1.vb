@@ -67,6 +67,7 @@ Public Class Form1
             DGV(classno).ColumnCount = 5                        'DataGridViewの列数に5を設定
             ' 31 rows are one Status row (row 0) plus ten trials of three rows each. Inform_Step
             ' and Save_DataGridView rely on this layout.
+            DGV(classno).AllowUserToAddRows = False             '行の追加を禁止(31行すべてを実際の行に)
             DGV(classno).RowCount = 31                          'DataGridViewの行数に31を設定
             DGV(classno).AutoSize = False                       'AutoSizeをFalseに
             ' Asc("A") to Asc("E") gives column indexes 0-4 with headers A-E.
