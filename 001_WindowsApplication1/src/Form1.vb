@@ -67,6 +67,7 @@ Public Class Form1
     Public Sub Set_sDGV(ByVal m As Integer, ByVal jColumn As Integer, ByVal iRow As Integer, ByVal s As String)
 
         DGV(m).Item(jColumn, iRow).Value = s
+        DGV(m).AutoResizeColumn(jColumn)
 
     End Sub
 
@@ -87,8 +88,8 @@ Public Class Form1
 
             DGV(i).Enabled = True
             DGV(i).ColumnCount = 5
-            DGV(i).RowCount = 1 + 3 * 10
             DGV(i).AllowUserToAddRows = False
+            DGV(i).RowCount = 1 + 3 * 10
             DGV(i).AutoSize = False
             For j = 65 To 69 'Asc("A")
                 DGV(i).Columns(j - 65).Frozen = False               '与えられたコンポーネントがすべてのフォーカスなしに適合していないスクロールの間に，凍結されていないようにします

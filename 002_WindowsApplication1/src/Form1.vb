@@ -161,6 +161,7 @@ Public Class Form1
     Public Sub Inform_Status(ByVal clsno As Integer, ByVal grpno As Integer, ByVal Status As String)
         ' grpno 1-5 maps to columns A-E, and row 0 is the Status row.
         DGV(clsno - 1)(grpno - 1, 0).Value = Status
+        DGV(clsno - 1).AutoResizeColumn(grpno - 1)              'DataGridViewの列の幅を自動測定
 
     End Sub
     Private Sub Set_ClassStatus(ByVal clsno As Integer, ByVal stts As Integer)      'ClassStatusを設定するルーチン
