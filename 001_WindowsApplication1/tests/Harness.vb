@@ -68,10 +68,12 @@ Public Module Server
     End Sub
 
     ' One step round of the five clients; closes the step notice and returns what each got.
+    ' Each step waits a moment, as a group does: 002 counts the last trial only after its
+    ' PRGRSS and chat notice.
     Public Function Round(cs As Client(), ParamArray steps() As Integer) As String()
         For i = 0 To 4
-            cs(i).Send("STEP", cs(i).Cls, cs(i).Grp, steps(i))
             Thread.Sleep(100)
+            cs(i).Send("STEP", cs(i).Cls, cs(i).Grp, steps(i))
         Next
         Notice("ステップ結果通知")
         Return cs.Select(Function(c) c.NextLine()).ToArray()

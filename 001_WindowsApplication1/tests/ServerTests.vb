@@ -63,8 +63,6 @@ Public Class ServerTests
                 all = String.Join(Sep, "ALLDATA", 5, 6, 4, 9, 3, 14, 2, 20, 1, 26)
                 Assert.All(cs, Sub(c) Assert.Equal(all, c.NextLine()))
                 Notice("チャット開始通知")
-                ' 002 counts trial 6 only once this notice is closed: the next steps wait for it.
-                Thread.Sleep(200)
             End If
         Next
         all = String.Join(Sep, "ALLDATA", 5, 10, 4, 17, 3, 26, 2, 36, 1, 46)
