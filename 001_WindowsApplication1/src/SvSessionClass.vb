@@ -31,7 +31,7 @@ Partial Class SvSessionClass
         ClWriter = New StreamWriter(ClStream, System.Text.Encoding.UTF8)
         ClWriter.AutoFlush = True
         ClWriter.NewLine = vbNewLine
-        ClWriteQueue = New Queue
+        ClWriteQueue = Queue.Synchronized(New Queue)
         ClWriteSignal = New AutoResetEvent(False)
         ClWriteLoopFlag = True
     End Sub

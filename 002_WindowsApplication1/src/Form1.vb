@@ -365,14 +365,14 @@ Public Class Form1
         Dim cnt As Integer
 
         For cnt = 0 To 4
-            ' The lock is taken per group, so it is held for one WriteLine at a time.
+            ' The lock is taken per group, so it is held for one SvWriteLine at a time.
             ' SvSessionList is read here under SyncRoot, and any other code touching it must use
             ' the same lock.
             SyncLock SvSessionList.SyncRoot
                 ' Row clno-1 holds the five group sessions of a class. An empty slot means no
                 ' group is connected there, and it is skipped.
                 If SvSessionList(clno - 1, cnt) IsNot Nothing Then
-                    SvSessionList(clno - 1, cnt).ClWriter.WriteLine(msgString)
+                    SvSessionList(clno - 1, cnt).SvWriteLine(msgString)
                 End If
             End SyncLock
         Next

@@ -39,7 +39,7 @@ Class SvSessionClass
         ClWriter = New StreamWriter(ClStream, Encoding.UTF8)
         ClWriter.AutoFlush = True
         ClWriter.NewLine = vbCrLf
-        ClWriteQueue = New Queue
+        ClWriteQueue = Queue.Synchronized(New Queue)
         ClWriteSignal = New AutoResetEvent(False)
         ClWriteLoopFlag = True
 
