@@ -13,11 +13,11 @@ Module Module1
     Public SvSessionList(MaxNoClass - 1, NoGroup - 1) As SvSessionClass
     Public ClassStatus(MaxNoClass - 1) As Integer
 
-    Public ChatLog1 As New ArrayList
-    Public ChatLog2 As New ArrayList
-    Public ChatLog3 As New ArrayList
-    Public ChatLog4 As New ArrayList
-    Public ChatLog5 As New ArrayList
+    Public ChatLog1 As ArrayList = ArrayList.Synchronized(New ArrayList)
+    Public ChatLog2 As ArrayList = ArrayList.Synchronized(New ArrayList)
+    Public ChatLog3 As ArrayList = ArrayList.Synchronized(New ArrayList)
+    Public ChatLog4 As ArrayList = ArrayList.Synchronized(New ArrayList)
+    Public ChatLog5 As ArrayList = ArrayList.Synchronized(New ArrayList)
 
     Public ExEndFlag(MaxNoClass - 1) As Boolean
 

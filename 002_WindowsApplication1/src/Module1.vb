@@ -22,11 +22,11 @@ Module Module1
     'セッションリスト
 
     Public ClassStatus(MaxNoClass - 1) As Integer '0:init,1:start,2:end
-    Public ChatLog1 As New ArrayList
-    Public ChatLog2 As New ArrayList
-    Public ChatLog3 As New ArrayList
-    Public ChatLog4 As New ArrayList
-    Public ChatLog5 As New ArrayList
+    Public ChatLog1 As ArrayList = ArrayList.Synchronized(New ArrayList)
+    Public ChatLog2 As ArrayList = ArrayList.Synchronized(New ArrayList)
+    Public ChatLog3 As ArrayList = ArrayList.Synchronized(New ArrayList)
+    Public ChatLog4 As ArrayList = ArrayList.Synchronized(New ArrayList)
+    Public ChatLog5 As ArrayList = ArrayList.Synchronized(New ArrayList)
     '各クラスのチャットログ
     'クラスの終了フラグ
     Public ExEndFlag(MaxNoClass - 1) As Boolean
