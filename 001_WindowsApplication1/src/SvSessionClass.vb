@@ -70,7 +70,7 @@ Partial Class SvSessionClass
 
     Private Sub Process_Command(ByVal RcvData As String)
         Log_SystemData("Rcv" + CStr(clClass) + "-" + clGroup + ">" + RcvData)
-        Dim cmd() As String = RcvData.Split(Splitter)
+        Dim cmd() As String = RcvData.Split(Splitter.ToCharArray(), 5)
         Select Case cmd(0)
             Case "ENTRY"
                 Process_Entry(cmd)

@@ -83,7 +83,7 @@ Class SvSessionClass
     End Sub
     Private Sub Process_Command(ByVal RcvData As String)
         'コマンド処理
-        Dim rcv() As String = RcvData.Split(Splitter)
+        Dim rcv() As String = RcvData.Split(Splitter.ToCharArray(), 5)
         Select Case rcv(0)
             Case "ENTRY"
                 Process_Entry(rcv)

@@ -86,6 +86,11 @@ Public Class ServerTests
             Assert.Equal(msg, b.NextLine())
             Dim box = Find(Of RichTextBox)("RichTextBox4")
             Assert.Contains("4-B>hello", OnUI(Function() box.Text))
+            ' A text that holds the separator reaches the groups and the monitor whole.
+            Dim text = "at 12" & Sep & "30"
+            b.Send("MSG", 0, 4, "B", text)
+            Assert.Equal(String.Join(Sep, "MSG", 0, 4, "B", text), a.NextLine())
+            Assert.True(Wait(Function() OnUI(Function() box.Text).Contains("4-B>" & text)), "monitor")
         End Using
     End Sub
 
