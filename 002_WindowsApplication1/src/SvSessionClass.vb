@@ -148,6 +148,7 @@ Class SvSessionClass
         Dim i As Integer   '一般的なカウンタ
         Dim odr(NoGroup - 1) As Integer  '一斉指示配列
         Dim stp As Integer
+        Dim okflag As Boolean  '全データ取り込み済み
 
         If clClass < 1 OrElse clClass > MaxNoClass OrElse clGrpNo < 1 OrElse clGrpNo > NoGroup Then
             Exit Sub
@@ -160,8 +161,11 @@ Class SvSessionClass
         End If
 
         '全データの取り込みをチェック
-        StepData(clClass - 1, clGrpNo - 1, TrialCounter(clClass - 1), 0) = stp
-        If Check_StepData() Then
+        SyncLock StepData.SyncRoot
+            StepData(clClass - 1, clGrpNo - 1, TrialCounter(clClass - 1), 0) = stp
+            okflag = Check_StepData()
+        End SyncLock
+        If okflag Then
             Calc_Progress()
             Cum_Progress()
             RaiseEvent SvStep(clClass)
