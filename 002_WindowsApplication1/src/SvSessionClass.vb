@@ -108,6 +108,7 @@ Class SvSessionClass
     Private Sub Process_Entry(ByRef cmd() As String)
         'Entry処理
         Dim okflag As Boolean
+        Dim freeflag As Boolean
         Dim i As Integer
         Dim cno As Integer
         Dim gno As Integer
@@ -119,7 +120,11 @@ Class SvSessionClass
             SvWriteLine("EERR:" & cmd(1) & ":" & cmd(2))
             Exit Sub
         End If
-        If SvSessionList(cno - 1, gno - 1) Is Nothing Then
+        SyncLock SvSessionList.SyncRoot
+            freeflag = SvSessionList(cno - 1, gno - 1) Is Nothing
+            If freeflag Then SvSessionList(cno - 1, gno - 1) = Me
+        End SyncLock
+        If freeflag Then
             clClass = cno
             clGroup = cmd(2)
             clGrpNo = gno
