@@ -87,11 +87,13 @@ Partial Class SvSessionClass
     Private Sub Process_Shutdown()
         If clClass <> 0 Then
             MainForm.Invoke(New sDGVDelegate(AddressOf MainForm.Set_sDGV), clClass-1, clGrpNo-1, 0, "Down")
-            ClSocket.Close()
             SyncLock SvSessionList.SyncRoot
                 SvSessionList(clClass-1, clGrpNo-1) = Nothing
             End SyncLock
         End If
+        ClSocket.Close()
+        ClWriteLoopFlag = False
+        ClWriteSignal.Set()
     End Sub
 
     '------------------------------------------------Process_Entry-----------------------------------------------

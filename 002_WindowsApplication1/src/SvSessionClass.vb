@@ -100,9 +100,11 @@ Class SvSessionClass
         'サーバースレッド終了
         If Not clClass = 0 Then
             RaiseEvent SvChgStatus(clClass, clGrpNo, "Down")
-            ClSocket.Close()
             SvSessionList(clClass - 1, clGrpNo - 1) = Nothing
         End If
+        ClSocket.Close()
+        ClWriteLoopFlag = False
+        ClWriteSignal.Set()
     End Sub
 
     Private Sub Process_Entry(ByRef cmd() As String)
