@@ -147,7 +147,7 @@ Public Class Form1
                 ssc.SvStartThread()
             End While
         Catch ex As Exception
-            MessageBox.Show(Me, ex.Message, _
+            Invoke(New MsgDelegate(AddressOf MessageBox.Show), Me, ex.Message, _
              "通信用スレッドエラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
