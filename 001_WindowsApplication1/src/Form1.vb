@@ -281,15 +281,15 @@ Public Class Form1
 
         ' Each entry's ToString is written as one line, so entries need to be comma-separated
         ' already to match the header columns.
-        Dim strProcessor As New System.IO.StreamWriter(fsw, System.Text.Encoding.GetEncoding("shift_jis"))
-        strProcessor.WriteLine(",クラス,グループ,メッセージ")
+        Dim sw As New System.IO.StreamWriter(fsw, System.Text.Encoding.GetEncoding("shift_jis"))
+        sw.WriteLine(",クラス,グループ,メッセージ")
         With chatLog
             For j = 0 To .Count - 1
-                strProcessor.WriteLine(.Item(j).ToString)
+                sw.WriteLine(.Item(j).ToString)
             Next j
         End With
 
-        strProcessor.Close()
+        sw.Close()
     End Sub
 
 
@@ -307,15 +307,15 @@ Public Class Form1
     Private Sub Save_DataGridView(ByVal clno As Integer, ByVal fName As String)
         Dim fsw As New FileStream(fName, FileMode.Create)
         Dim i, j, k As Integer
-        Dim strProcessor As System.IO.StreamWriter
-        Dim P As String
-        Dim T() As String = {"入力ステップ,", "進度,", "累積進度,"}
+        Dim sw As System.IO.StreamWriter
+        Dim lstr As String
+        Dim itemNames() As String = {"入力ステップ,", "進度,", "累積進度,"}
         Dim grid As DataGridView
 
-        strProcessor = New System.IO.StreamWriter(fsw, System.Text.Encoding.GetEncoding("shift_jis"))
+        sw = New System.IO.StreamWriter(fsw, System.Text.Encoding.GetEncoding("shift_jis"))
 
         Try
-            strProcessor.WriteLine(",グループA,グループB,グループC,グループD,グループE")
+            sw.WriteLine(",グループA,グループB,グループC,グループD,グループE")
             grid = DGV(clno - 1)
 
             For i = 1 To grid.Rows.Count - 1 Step 3
@@ -323,26 +323,26 @@ Public Class Form1
                     If k = 0 Then
                         ' Block start rows are 1, 4, 7 ... 28, so i \ 3 + 1 gives the step number.
                         ' For i = 4 that is 4 \ 3 + 1 = 2.
-                        P = "第" + CStr(i \ 3 + 1) + "回"
+                        lstr = "第" + CStr(i \ 3 + 1) + "回"
                     Else
-                        P = "      "
+                        lstr = "      "
                     End If
-                    P = P & T(k)
+                    lstr = lstr & itemNames(k)
                     For j = 0 To grid.Columns.Count - 1
                         ' Empty cells are written as 0, so every line has the label plus five
                         ' values for groups A to E.
                         If grid.Rows(i + k).Cells(j).Value <> Nothing Then
-                            P = P + grid.Rows(i + k).Cells(j).Value.ToString
+                            lstr = lstr + grid.Rows(i + k).Cells(j).Value.ToString
                         Else
-                            P = P + "0"
+                            lstr = lstr + "0"
                         End If
                         If j < grid.Columns.Count - 1 Then
-                            P = P + ","
+                            lstr = lstr + ","
                         End If
 
                     Next j
 
-                    strProcessor.WriteLine(P)
+                    sw.WriteLine(lstr)
                 Next k
             Next i
 
@@ -351,7 +351,7 @@ Public Class Form1
         Catch ex As Exception
             Invoke(New MsgDelegate(AddressOf MessageBox.Show), Me, ex.Message, "結果ファイル出力エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
-        strProcessor.Close()
+        sw.Close()
 
 
     End Sub
@@ -375,15 +375,15 @@ Public Class Form1
         Dim fsw As New FileStream(fName, FileMode.Create)
         Dim j As Integer
 
-        Dim strProcessor As New System.IO.StreamWriter(fsw, System.Text.Encoding.GetEncoding("shift_jis"))
+        Dim sw As New System.IO.StreamWriter(fsw, System.Text.Encoding.GetEncoding("shift_jis"))
 
         With SysLog
             For j = 0 To .Count - 1
-                strProcessor.WriteLine(.Item(j).ToString)
+                sw.WriteLine(.Item(j).ToString)
             Next j
         End With
 
-        strProcessor.Close()
+        sw.Close()
     End Sub
     Public Sub Send_AllGroups(ByVal clno As Integer, ByVal msgString As String)
         Dim i As Integer

@@ -27,7 +27,7 @@ Module Module1
     Public Delegate Function MsgDelegate(ByVal owner As IWin32Window, ByVal s As String, ByVal cptn As String, ByVal btn As MessageBoxButtons, ByVal icn As MessageBoxIcon) As Object
     Public Delegate Sub RTBDelegate(ByVal i As Integer, ByVal j As String, ByVal s As String)
     Public Delegate Sub btnDelegate(ByVal btnObj As Button, ByVal OnOff As Boolean)
-    Public Delegate Sub iDGVDelegate(ByVal m As Integer, ByVal iRow As Integer, ByVal jColumn As Integer, ByVal i As Integer) 'DATAGRID
-    Public Delegate Sub sDGVDelegate(ByVal m As Integer, ByVal iRow As Integer, ByVal jColumn As Integer, ByVal s As String)
+    Public Delegate Sub iDGVDelegate(ByVal m As Integer, ByVal jColumn As Integer, ByVal iRow As Integer, ByVal i As Integer) 'DATAGRID
+    Public Delegate Sub sDGVDelegate(ByVal m As Integer, ByVal jColumn As Integer, ByVal iRow As Integer, ByVal s As String)
 
 End Module

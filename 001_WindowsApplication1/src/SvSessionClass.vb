@@ -4,7 +4,7 @@ Imports System.Threading
 
 Partial Class SvSessionClass
 
-    Public Structure OderData
+    Public Structure OrderData
         Dim grpno As Integer
         Dim stp As Integer
     End Structure
@@ -37,13 +37,13 @@ Partial Class SvSessionClass
     End Sub
     '--------------------------------------SvStartThread------------------------------------------------
     Sub SvStartThread()
-        Dim RcvThred As New Thread(AddressOf SvReceiveThread)
-        RcvThred.IsBackground = True
-        RcvThred.Start()
+        Dim RcvThread As New Thread(AddressOf SvReceiveThread)
+        RcvThread.IsBackground = True
+        RcvThread.Start()
 
-        Dim SendThred As New Thread(AddressOf SvSendThread)
-        SendThred.IsBackground = True
-        SendThred.Start()
+        Dim SendThread As New Thread(AddressOf SvSendThread)
+        SendThread.IsBackground = True
+        SendThread.Start()
 
     End Sub
 
@@ -203,8 +203,8 @@ Partial Class SvSessionClass
     '----------------------------------------Calc_Order----------------------------------------------
     Private Sub Calc_Order(ByVal clno as Integer, ByVal tno As Integer, ByRef ord() As Integer)
         Dim i, j As Integer
-        Dim tempOrder As OderData
-        Dim tempData(0 To (NoGroup-1)) As OderData
+        Dim tempOrder As OrderData
+        Dim tempData(0 To (NoGroup-1)) As OrderData
 
         'work data
         For i = 0 To (NoGroup-1)

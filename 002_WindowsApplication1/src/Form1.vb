@@ -155,8 +155,8 @@ Public Class Form1
         MessageBox.Show("クラス" & ClassNo & "の" & TrialNO & "試行目が終了しました。チャットを開始する場合はチャット開始ボタンを押してください", "チャット開始通知", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
     End Sub
-    Public Sub Inform_Msg(ByVal ClassNo As Integer, ByVal GrpoupNam As String, ByVal TrialNo As Integer, ByVal msg As String)      'Msgイベントが発生したときの処理
-        RTBX(ClassNo - 1).AppendText(ClassNo & "-" & GrpoupNam & ">" & msg & vbCrLf)
+    Public Sub Inform_Msg(ByVal ClassNo As Integer, ByVal GroupName As String, ByVal TrialNo As Integer, ByVal msg As String)      'Msgイベントが発生したときの処理
+        RTBX(ClassNo - 1).AppendText(ClassNo & "-" & GroupName & ">" & msg & vbCrLf)
     End Sub
     Public Sub Inform_Status(ByVal clsno As Integer, ByVal grpno As Integer, ByVal Status As String)
         ' grpno 1-5 maps to columns A-E, and row 0 is the Status row.
@@ -310,7 +310,7 @@ Public Class Form1
         Next
     End Sub
     Private Sub Save_DataGridView(ByVal clno As Integer, ByVal fName As String)          'DataGridViewをシリアライズして出力するルーチン
-        Dim stp() As String = {"入力ステップ,", "進度,", "累積進度,"}      'ステップ行の項目名の定義
+        Dim itemNames() As String = {"入力ステップ,", "進度,", "累積進度,"}      'ステップ行の項目名の定義
         Dim fout As New FileStream(fName, FileMode.Create)
         Dim sw As New StreamWriter(fout, System.Text.Encoding.GetEncoding("shift_jis"))     'ストリームの作成
         Dim row As Integer
@@ -332,7 +332,7 @@ Public Class Form1
                         Else                                'それ以降は「        」を先頭に（空白１つ２回で１文字分）
                             lstr = "      "
                         End If
-                        lstr = lstr & stp(spn)              'ステップ行の項目名を追加
+                        lstr = lstr & itemNames(spn)        'ステップ行の項目名を追加
                         For col = 0 To .Columns.Count - 1   'A列から最後の列までの値を順に
                             If CStr(.Rows(row + spn).Cells(col).Value) <> "" Then     '空文字でなければ
                                 lstr = lstr & .Rows(row + spn).Cells(col).Value.ToString    '値を追加

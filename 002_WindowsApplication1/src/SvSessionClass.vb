@@ -19,7 +19,7 @@ Class SvSessionClass
     Dim clGroup As String
     Dim clGrpNo As Integer
 
-    Structure OderData
+    Structure OrderData
         Dim grpno As Integer
         Dim stp As Integer
     End Structure
@@ -223,8 +223,8 @@ Class SvSessionClass
     Private Sub Calc_Order(ByVal clno As Integer, ByVal tno As Integer, ByRef ord() As Integer)
         Dim gcnt As Integer = 0
         Dim gcnt2 As Integer = 0
-        Dim tmporder As OderData
-        Dim odr(NoGroup - 1) As OderData
+        Dim tmporder As OrderData
+        Dim odr(NoGroup - 1) As OrderData
 
         '初期値設定
         For gcnt = 0 To NoGroup - 1
