@@ -83,13 +83,13 @@ Public Class Form1
         btnChtStart = {btnChtStart0, btnChtStart1, btnChtStart2, btnChtStart3, btnChtStart4, btnChtStart5}
         btnChtEnd = {btnChtEnd0, btnChtEnd1, btnChtEnd2, btnChtEnd3, btnChtEnd4, btnChtEnd5}
 
-        For i = 0 To 4
+        For i = 0 To MaxNoClass - 1
             TabControl1.TabPages.Item(i).Visible = True
 
             DGV(i).Enabled = True
-            DGV(i).ColumnCount = 5
+            DGV(i).ColumnCount = NoGroup
             DGV(i).AllowUserToAddRows = False
-            DGV(i).RowCount = 1 + 3 * 10
+            DGV(i).RowCount = 1 + 3 * NoTrial
             DGV(i).AutoSize = False
             For j = 65 To 69 'Asc("A")
                 DGV(i).Columns(j - 65).Frozen = False               '与えられたコンポーネントがすべてのフォーカスなしに適合していないスクロールの間に，凍結されていないようにします
@@ -101,7 +101,7 @@ Public Class Form1
             DGV(i).AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells
 
             DGV(i).Rows(0).HeaderCell.Value = "Status"
-            For j = 1 To 10
+            For j = 1 To NoTrial
                 '凍結されていない，すべてのスクロールが´j * 3を適合する場合，時によってスクロールする可能性のある，を適合するため
                 DGV(i).Rows(j * 3 - 2).Frozen = False
                 DGV(i).Rows(j * 3 - 1).Frozen = False
@@ -120,7 +120,7 @@ Public Class Form1
 
         Next i
 
-        For i = 0 To 5
+        For i = 0 To MaxNoClass
             AddHandler btnExStrt(i).Click, AddressOf btnExStart_Click
             AddHandler btnExEnd(i).Click, AddressOf btnExEnd_Click
             AddHandler btnChtStart(i).Click, AddressOf btnChtStart_Click
@@ -256,7 +256,7 @@ Public Class Form1
         Dim i As Integer
         Dim fName As String
 
-        For i = 0 To 4
+        For i = 0 To MaxNoClass - 1
             fName = Gen_FileName("C", i + 1)
             ' Only classes with at least one trial get a chat log file.
             If TrialCounter(i) > 0 Then
@@ -296,7 +296,7 @@ Public Class Form1
     Private Sub Output_Result()
         Dim i As Integer
         Dim fName As String
-        For i = 0 To 4
+        For i = 0 To MaxNoClass - 1
             If TrialCounter(i) > 0 Then
                 fName = Gen_FileName("S", i + 1)
                 Save_DataGridView(i + 1, fName)
@@ -391,7 +391,7 @@ Public Class Form1
         ' The lock keeps the session table stable while sending. clno is 1-based, and Nothing
         ' slots are skipped.
         SyncLock SvSessionList.SyncRoot
-            For i = 0 To 4
+            For i = 0 To NoGroup - 1
                 If SvSessionList(clno - 1, i) IsNot Nothing Then
                     SvSessionList(clno - 1, i).SvWriteLine(msgString)
                 End If

@@ -9,7 +9,7 @@ Module Module1
     Public Const Splitter As String = vbTab 'data spliter
 
     Public TrialCounter(MaxNoClass - 1) As Integer
-    Public StepData(MaxNoClass - 1, NoStep - 1, NoTrial - 1, 2) As Integer
+    Public StepData(MaxNoClass - 1, NoGroup - 1, NoTrial - 1, 2) As Integer
     Public SvSessionList(MaxNoClass - 1, NoGroup - 1) As SvSessionClass
     Public ClassStatus(MaxNoClass - 1) As Integer
 

@@ -181,7 +181,7 @@ Partial Class SvSessionClass
         Dim g As Integer
         Dim OutStr As String
         For g=0 To (NoGroup-1)
-            OutStr = "PRGRSS" & vbTab & StepData(clno-1, g, tCount, 1)
+            OutStr = "PRGRSS" & Splitter & StepData(clno-1, g, tCount, 1)
             SyncLock SvSessionList.SyncRoot
                 If Not SvSessionList(clno-1, g) Is Nothing _
                     Then SvSessionList(clno-1, g).SvWriteLine(OutStr)
@@ -195,7 +195,7 @@ Partial Class SvSessionClass
         Dim OutStr As String = "ALLDATA"
 
         For j=0 To (NoGroup-1)
-            OutStr &= vbTab & ord(j) & vbTab & StepData(clno-1, j, tno, 2)
+            OutStr &= Splitter & ord(j) & Splitter & StepData(clno-1, j, tno, 2)
         Next
         Send_AllGroups(clno, OutStr)
     End Sub
@@ -236,9 +236,9 @@ Partial Class SvSessionClass
 
     Private Sub Calc_Progress()
         Set_Progress(1, 1)
-        For i = 2 To 5
+        For i = 2 To MaxStep
             Dim iCount As Integer = Count_Step(i)
-            If (iCount <= (6 - i)) And (iCount <> 0) Then
+            If (iCount <= (MaxStep + 1 - i)) And (iCount <> 0) Then
                 Set_Progress(i, i)
             Else
                 Set_Progress(i, 0)
@@ -294,7 +294,7 @@ Partial Class SvSessionClass
                 End If
             Next
         End SyncLock
-        If cnt >= 5 Then
+        If cnt >= NoGroup Then
             Check_StepData = True
         End If
     End Function

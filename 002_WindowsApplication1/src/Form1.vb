@@ -61,14 +61,14 @@ Public Class Form1
         btnChtStart = New Button() {btnChtStart0, btnChtStart1, btnChtStart2, btnChtStart3, btnChtStart4, btnChtStart5}    'btnChtStartオブジェクトの配列
         btnChtEnd = New Button() {btnChtEnd0, btnChtEnd1, btnChtEnd2, btnChtEnd3, btnChtEnd4, btnChtEnd5}        'btnChtEndオブジェクトの配列
 
-        For classno = 0 To 4            'クラスごとのタブコントロールの初期化
+        For classno = 0 To MaxNoClass - 1 'クラスごとのタブコントロールの初期化
             TabControl1.TabPages(classno).Visible = True        'タブページの表示
             DGV(classno).Enabled = True                         'DataGridViewオブジェクトの有効化
-            DGV(classno).ColumnCount = 5                        'DataGridViewの列数に5を設定
+            DGV(classno).ColumnCount = NoGroup                  'DataGridViewの列数に5を設定
             ' 31 rows are one Status row (row 0) plus ten trials of three rows each. Inform_Step
             ' and Save_DataGridView rely on this layout.
             DGV(classno).AllowUserToAddRows = False             '行の追加を禁止(31行すべてを実際の行に)
-            DGV(classno).RowCount = 31                          'DataGridViewの行数に31を設定
+            DGV(classno).RowCount = 1 + 3 * NoTrial             'DataGridViewの行数に31を設定
             DGV(classno).AutoSize = False                       'AutoSizeをFalseに
             ' Asc("A") to Asc("E") gives column indexes 0-4 with headers A-E.
             For collno = Asc("A") To Asc("E")                   '列名 → A,B,C,D,E
@@ -79,7 +79,7 @@ Public Class Form1
             DGV(classno).ScrollBars = ScrollBars.Both           '両方向にスクロールバーの表示
             DGV(classno).AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells 'DataGridView全体の列の幅を自動測定
             DGV(classno).Rows(0).HeaderCell.Value = "Status"    '行名 → Status,第Ｎ回入力ステップ
-            For stp = 1 To 10                                   '第Ｎ回入力ステップ,進度,累積進度
+            For stp = 1 To NoTrial                              '第Ｎ回入力ステップ,進度,累積進度
                 ' Trial stp uses rows stp*3-2, stp*3-1 and stp*3, e.g. stp=1 gives rows 1-3 and
                 ' stp=10 gives rows 28-30.
                 DGV(classno).Rows(stp * 3 - 2).Frozen = False   'DataGridViewの行の凍結を解除
@@ -92,7 +92,7 @@ Public Class Form1
             DGV(classno).AutoResizeRowHeadersWidth(DataGridViewRowHeadersWidthSizeMode.AutoSizeToAllHeaders)      'DataGridView行のヘッダーの幅を自動測定
         Next
         ' The loop covers index 0 so the all-class buttons share the same handlers.
-        For classno = 0 To 5
+        For classno = 0 To MaxNoClass
             AddHandler btnExStrt(classno).Click, AddressOf Me.btnExStart_Click              '実験開始ボタンのアドレスハンドラをバインド
             AddHandler btnExEnd(classno).Click, AddressOf Me.btnExEnd_Click                '実験終了ボタンのアドレスハンドラをバインド
             AddHandler btnChtStart(classno).Click, AddressOf Me.btnChtStart_Click          'チャット開始ボタンのアドレスハンドラをバインド
@@ -140,7 +140,7 @@ Public Class Form1
     Public Sub Inform_Step(ByVal ClassNo As Integer)       'Stepイベントが発生したときの処理
         Dim col As Integer              '列用のカウンタ
 
-        For col = 0 To 4                        'DataGridViewの第Ｎ入力ステップ、進度、累積進度のセルに値を設定
+        For col = 0 To NoGroup - 1              'DataGridViewの第Ｎ入力ステップ、進度、累積進度のセルに値を設定
             ' Trial t (0-based TrialCounter) fills grid rows (t+1)*3-2 to (t+1)*3, e.g. t=0 gives
             ' rows 1-3 and t=9 gives rows 28-30. StepData is indexed here as class, group column,
             ' trial, then 0/1/2 for step, progress and cumulative progress.
@@ -364,7 +364,7 @@ Public Class Form1
     Public Sub Send_AllGroups(ByVal clno As Integer, ByVal msgString As String)     '全てのクライアントにメッセージを送信するルーチン
         Dim cnt As Integer
 
-        For cnt = 0 To 4
+        For cnt = 0 To NoGroup - 1
             ' The lock is taken per group, so it is held for one SvWriteLine at a time.
             ' SvSessionList is read here under SyncRoot, and any other code touching it must use
             ' the same lock.

@@ -119,7 +119,7 @@ Class SvSessionClass
         End If
         gno = Asc(cmd(2)) - Asc("A") + 1
         If cno < 1 OrElse cno > MaxNoClass OrElse gno < 1 OrElse gno > NoGroup Then
-            SvWriteLine("EERR:" & cmd(1) & ":" & cmd(2))
+            SvWriteLine("EERR" & Splitter & cmd(1) & Splitter & cmd(2))
             Exit Sub
         End If
         SyncLock SvSessionList.SyncRoot
@@ -145,7 +145,7 @@ Class SvSessionClass
                 RaiseEvent SvEntry(clClass)
             End If
         Else
-            SvWriteLine("EERR:" & cmd(1) & ":" & cmd(2))
+            SvWriteLine("EERR" & Splitter & cmd(1) & Splitter & cmd(2))
             Exit Sub
         End If
     End Sub
@@ -201,8 +201,8 @@ Class SvSessionClass
         'グループの進行状況送信
         Dim groupcounter As Integer = 0
         Dim msgstring As String
-        For groupcounter = 0 To 4
-            msgstring = "PRGRSS:" & StepData(clno - 1, groupcounter, TrialCounter(clno - 1), 1)
+        For groupcounter = 0 To NoGroup - 1
+            msgstring = "PRGRSS" & Splitter & StepData(clno - 1, groupcounter, TrialCounter(clno - 1), 1)
             SyncLock SvSessionList.SyncRoot
                 If Not SvSessionList(clno - 1, groupcounter) Is Nothing Then SvSessionList(clno - 1, groupcounter).SvWriteLine(msgstring)
             End SyncLock
@@ -213,8 +213,8 @@ Class SvSessionClass
         'データセット送信
         Dim msgstring As String = "ALLDATA"
         Dim grpcounter As Integer = 0
-        For grpcounter = 0 To 4
-            msgstring &= ":" & ord(grpcounter) & ":" & StepData(clno - 1, grpcounter, tno, 2)
+        For grpcounter = 0 To NoGroup - 1
+            msgstring &= Splitter & ord(grpcounter) & Splitter & StepData(clno - 1, grpcounter, tno, 2)
         Next
 
         Send_AllGroups(clno, msgstring)
@@ -273,7 +273,7 @@ Class SvSessionClass
         '累積進行数計算サブルーチン
         Dim sc As Integer
 
-        For sc = 0 To NoStep - 1
+        For sc = 0 To NoGroup - 1
             If TrialCounter(clClass - 1) = 0 Then
                 StepData(clClass - 1, sc, TrialCounter(clClass - 1), 2) = StepData(clClass - 1, sc, TrialCounter(clClass - 1), 1)
             Else
@@ -318,13 +318,13 @@ Class SvSessionClass
             Next
         End SyncLock
 
-        Check_StepData = If(chkstpdata < 5, False, True)
+        Check_StepData = chkstpdata >= NoGroup
 
     End Function
 
     Private Sub Process_MSG(ByVal cmd() As String)
         'メッセージ処理処理
-        Send_AllGroups(clClass, "MSG:" & TrialCounter(clClass - 1) & ":" & clClass & ":" & clGroup & ":" & cmd(4))
+        Send_AllGroups(clClass, "MSG" & Splitter & TrialCounter(clClass - 1) & Splitter & clClass & Splitter & clGroup & Splitter & cmd(4))
 
         Save_Log(clClass, cmd)
 
@@ -369,7 +369,7 @@ Class SvSessionClass
     Public Sub Send_AllGroups(ByVal clno As Integer, ByVal msgString As String)
         '全groupにデータ送信
         Dim groupcounter As Integer = 0
-        For groupcounter = 0 To 4
+        For groupcounter = 0 To NoGroup - 1
             SyncLock SvSessionList.SyncRoot
                 If Not SvSessionList(clno - 1, groupcounter) Is Nothing Then SvSessionList(clno - 1, groupcounter).SvWriteLine(msgString)
             End SyncLock
