@@ -170,7 +170,6 @@ Public Class Form1
         End SyncLock
     End Sub
     Private Sub btnExStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim n(5) As Integer
         Dim i As Integer
 
         ' Tags are the strings "0" to "5", compared as numbers through late binding. "0" marks the
@@ -345,8 +344,6 @@ Public Class Form1
                     sw.WriteLine(lstr)
                 Next k
             Next i
-
-            grid = Nothing
 
         Catch ex As Exception
             Invoke(New MsgDelegate(AddressOf MessageBox.Show), Me, ex.Message, "結果ファイル出力エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)

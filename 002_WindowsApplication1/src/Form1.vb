@@ -51,7 +51,6 @@ Public Class Form1
         Dim classno As Integer
         Dim collno As Integer
         Dim stp As Integer
-        Dim gcol As Integer
         DGV = New DataGridView() {DataGridView1, DataGridView2, DataGridView3, DataGridView4, DataGridView5}  'DataGridViewオブジェクトの配列
         RTBX = New RichTextBox() {RichTextBox1, RichTextBox2, RichTextBox3, RichTextBox4, RichTextBox5}        'RichTextBoxオブジェクトの配列
         ' The button arrays have six entries, with index 0 being the all-class button. DGV and
@@ -182,7 +181,6 @@ Public Class Form1
     End Sub
     Private Sub btnExStart_Click(ByVal sender As Object, ByVal e As System.EventArgs)   '実験開始ボタンクリック時の処理１
         Dim clsno As Integer
-        Dim clscount(5) As Integer
         ' Tag is the designer string "0"-"5", compared and converted late-bound. Tag 0 marks the
         ' all-class buttons on the form.
         If sender.tag > 0 Then            '０以外の場合（クラス単位の指定）
